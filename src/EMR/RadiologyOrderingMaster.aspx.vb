@@ -205,10 +205,13 @@ Partial Class EMR_RadiologyOrderingMaster
                         prow("Cancelled") = CType(tmpRpt.Items(j).FindControl("hdnCancelled"), HtmlInputHidden).Value
                         prow("PON_TotalViews") = CType(tmpRpt.Items(j).FindControl("hdnTotalviews"), HtmlInputHidden).Value
                         prow("PEC_Allowduplicate") = CType(tmpRpt.Items(j).FindControl("hdnduplicate"), HtmlInputHidden).Value
+                        prow("PO_CODE") = CType(tmpRpt.Items(j).FindControl("hdnPoCode"), HtmlInputHidden).Value
+                        prow("PD_CODE") = CType(tmpRpt.Items(j).FindControl("hdnProCode"), HtmlInputHidden).Value
                         odt1.Rows.Add(prow)
 
                     Else
                         prow = odt1.NewRow()
+                        NxtSlno = NxtSlno + 1
                         prow("slno") = NxtSlno
                         prow("Organ") = CType(tmpRpt.Items(j).FindControl("hdnOrgan"), HtmlInputHidden).Value
                         prow("Position") = CType(tmpRpt.Items(j).FindControl("hdnPosition"), HtmlInputHidden).Value
@@ -225,6 +228,7 @@ Partial Class EMR_RadiologyOrderingMaster
                             objgenfunction.RunScript(Me, "ShowError('Warning','Cannot remove, Transaction exist');", False)
                             Exit Sub
                         End If
+                        odt1.Rows.Add(prow)
                     End If
                 Next
                 tmpRpt = Nothing
