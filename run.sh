@@ -63,7 +63,7 @@ http {
 }
 CONF
     nginx -c "$RUN/nginx.conf"
-    for _ in $(seq 60); do curl -so /dev/null "${SITE_URL}Login.aspx" && break; sleep 1; done
+    for _ in $(seq 60); do curl -sfo /dev/null "${SITE_URL}Login.aspx" && break; sleep 1; done
     echo "Radiology Ordering Master: ${SITE_URL}EMR/RadiologyOrderingMaster.aspx"
 }
 
