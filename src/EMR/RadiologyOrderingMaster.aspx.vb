@@ -173,12 +173,12 @@ Partial Class EMR_RadiologyOrderingMaster
                         con2 = RptrRadDetailsEntry.Controls(RptrRadDetailsEntry.Controls.Count - 1).Controls(0)
                         CType(con2.FindControl("hidFootItemId"), HtmlInputHidden).Value = CType(RptrRadDetailsEntry.Items(j).FindControl("hdnItemId"), HtmlInputHidden).Value
                         CType(con2.FindControl("hidFootOrganCode"), HtmlInputHidden).Value = CType(RptrRadDetailsEntry.Items(j).FindControl("hdnOrgan"), HtmlInputHidden).Value
-                        CType(con2.FindControl("hidFootOrgan"), HtmlInputHidden).Value = CType(RptrRadDetailsEntry.Items(j).FindControl("hdnOrgan"), HtmlInputHidden).Value
+                        CType(con2.FindControl("hidFootOrgan"), HtmlInputHidden).Value = CType(RptrRadDetailsEntry.Items(j).FindControl("hdnPoCode"), HtmlInputHidden).Value
                         CType(con2.FindControl("hidFootPosition"), HtmlInputHidden).Value = CType(RptrRadDetailsEntry.Items(j).FindControl("hdnPosition"), HtmlInputHidden).Value
                         CType(con2.FindControl("txtRadOrganDetails"), HtmlInputText).Value = CType(RptrRadDetailsEntry.Items(j).FindControl("hdnOrgan"), HtmlInputHidden).Value
                         CType(con2.FindControl("optOrganSpec"), HtmlSelect).Value = CType(RptrRadDetailsEntry.Items(j).FindControl("hdnPosition"), HtmlInputHidden).Value
                         CType(con2.FindControl("txtRadProcedure"), HtmlInputText).Value = CType(RptrRadDetailsEntry.Items(j).FindControl("hdnProcedure"), HtmlInputHidden).Value
-                        CType(con2.FindControl("hidFootProcedure"), HtmlInputHidden).Value = CType(RptrRadDetailsEntry.Items(j).FindControl("hdnProcedure"), HtmlInputHidden).Value
+                        CType(con2.FindControl("hidFootProcedure"), HtmlInputHidden).Value = CType(RptrRadDetailsEntry.Items(j).FindControl("hdnProCode"), HtmlInputHidden).Value
                         CType(con2.FindControl("hidfoottotalviews"), HtmlInputHidden).Value = CType(RptrRadDetailsEntry.Items(j).FindControl("hdnTotalviews"), HtmlInputHidden).Value
                         CType(con2.FindControl("txttotalViews"), HtmlInputText).Value = CType(RptrRadDetailsEntry.Items(j).FindControl("hdnTotalviews"), HtmlInputHidden).Value
                         CType(con2.FindControl("chkfootduplicate"), HtmlInputCheckBox).Checked = IIf(CType(RptrRadDetailsEntry.Items(j).FindControl("hdnduplicate"), HtmlInputHidden).Value = "Y", "true", "false")
@@ -357,6 +357,7 @@ Partial Class EMR_RadiologyOrderingMaster
             End If
         Catch ex As Exception
             _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            _genFun.RunScript(Me, "ShowError('Error','Error While Saving')", False)
             hdnPosClear.Value = "N"
             confirm_value.Value = ""
             RunScript("$('#hdnPosClear').val('N');$('#confirm_value').val('');")
@@ -419,7 +420,7 @@ Partial Class EMR_RadiologyOrderingMaster
                 ImgRadimage.Src = objHospitalSettingsDto.WebImagePath & "\RadiologyImg\" & dt2.Rows(0)("PE_IMAGENAME")
                 txtFilename.Value = dt2.Rows(0)("PE_IMAGENAME")
                 If Not IsDBNull(dt2.Rows(0)("PEC_COORDINATE")) Then
-                    txtCoords.Value = "'" & dt2.Rows(0)("PEC_COORDINATE") & "'"
+                    txtCoords.Value = "'" & HttpUtility.JavaScriptStringEncode(dt2.Rows(0)("PEC_COORDINATE")) & "'"
                     If Not txtCoords.Value = "'0'" Then
                         Dim strcoords As String
                         strcoords = txtCoords.Value
@@ -468,7 +469,7 @@ Partial Class EMR_RadiologyOrderingMaster
             Dim filePath As String
             Dim destinationPath As String
             If ImageUpload.HasFile Then
-                PicClass = System.IO.Path.GetExtension(ImageUpload.FileName)
+                PicClass = System.IO.Path.GetExtension(ImageUpload.FileName).ToLower()
                 If PicClass <> ".gif" And PicClass <> ".png" And PicClass <> ".jpg" And PicClass <> ".jpeg" And PicClass <> ".bmp" Then
                     RunScript("ShowError('Warning','Uploaded file type is not allowed');")
                     Exit Sub
@@ -485,6 +486,7 @@ Partial Class EMR_RadiologyOrderingMaster
             End If
         Catch ex As Exception
             _genFun.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
+            RunScript("ShowError('Error','Error While Uploading');")
         End Try
     End Sub
     Private Function FolderCreate(ByVal folder_name As String, ByVal userName As String, ByVal pass As String, ByVal ftpPath As String, ByVal patientfolder As String) As Boolean
@@ -498,9 +500,9 @@ Partial Class EMR_RadiologyOrderingMaster
             folderresponse.Close()
         Catch ex As System.Net.WebException
             Dim folderresponse As System.Net.FtpWebResponse = DirectCast(ex.Response, System.Net.FtpWebResponse)
-            folderresponse.Close()
-            If folderresponse.StatusCode = Net.FtpStatusCode.ActionNotTakenFileUnavailable Then
-                If InStr(folderresponse.StatusDescription, "The system cannot find the path specified") > 0 Then
+            folderresponse?.Close()
+            If folderresponse IsNot Nothing AndAlso folderresponse.StatusCode = Net.FtpStatusCode.ActionNotTakenFileUnavailable Then
+                If InStr(folderresponse.StatusDescription, "The system cannot find the path specified") > 0 And folder_name <> patientfolder Then
                     If FolderCreate(patientfolder, userName, pass, ftpPath, patientfolder) Then
                         If FolderCreate(folder_name, userName, pass, ftpPath, patientfolder) Then
                             Return True
@@ -512,7 +514,7 @@ Partial Class EMR_RadiologyOrderingMaster
                     Return True
                 End If
             End If
-            folderresponse.Close()
+            folderresponse?.Close()
             Dim objgenfunction As New GenFunction
             objgenfunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
         End Try
@@ -538,10 +540,11 @@ Partial Class EMR_RadiologyOrderingMaster
             End Using
 
             ftp_request.ContentLength = filecontent.Length
-            Dim requestStream As System.IO.Stream = ftp_request.GetRequestStream()
-            requestStream.Write(filecontent, 0, filecontent.Length)
-            requestStream.Close()
+            Using requestStream As System.IO.Stream = ftp_request.GetRequestStream()
+                requestStream.Write(filecontent, 0, filecontent.Length)
+            End Using
             Dim ftp_responce As Net.FtpWebResponse = ftp_request.GetResponse
+            ftp_responce.Close()
 
             Return True
         Catch ex As Net.WebException
