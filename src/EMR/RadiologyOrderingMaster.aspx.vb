@@ -49,8 +49,6 @@ Partial Class EMR_RadiologyOrderingMaster
         Dim novrecord As Integer = 0
         Dim NxtSlno As Integer = 0
         Dim objgenfunction As GenFunction
-        Dim voo As New RadiologyOrderingDto
-        Dim vo As New RadiologyItem
         Dim rob As New RadiologyResultBLL
 
         objgenfunction = New GenFunction
@@ -219,11 +217,8 @@ Partial Class EMR_RadiologyOrderingMaster
                         prow("Cancelled") = "1"
                         prow("PON_TotalViews") = CType(tmpRpt.Items(j).FindControl("hdnTotalviews"), HtmlInputHidden).Value
                         prow("PEC_Allowduplicate") = CType(tmpRpt.Items(j).FindControl("hdnduplicate"), HtmlInputHidden).Value
-                        vo.OrganCode = CType(tmpRpt.Items(j).FindControl("hdnPoCode"), HtmlInputHidden).Value
                         prow("PO_CODE") = CType(tmpRpt.Items(j).FindControl("hdnPoCode"), HtmlInputHidden).Value
                         prow("PD_CODE") = CType(tmpRpt.Items(j).FindControl("hdnProCode"), HtmlInputHidden).Value
-                        vo.PositionCode = prow("Position")
-                        vo.ProcedureDesc = prow("ProDescript")
                         If Not rob.DeleteRecord(hdnRadDescript.Value, CType(tmpRpt.Items(j).FindControl("hdnProCode"), HtmlInputHidden).Value, CType(tmpRpt.Items(j).FindControl("hdnPoCode"), HtmlInputHidden).Value) Then
                             objgenfunction.RunScript(Me, "ShowError('Warning','Cannot remove, Transaction exist');", False)
                             Exit Sub
@@ -241,15 +236,11 @@ Partial Class EMR_RadiologyOrderingMaster
 
             Case "ClearRow"
                 RunScript("$('#RptrRadDetailsEntry_txtRadOrganDetails').val('');$('#RptrRadDetailsEntry_txtRadProcedure').val('');", True)
-                Dim tmpRpt As Repeater
-                tmpRpt = RptrRadDetailsEntry
                 RptrRadDetailsEntry.Controls(RptrRadDetailsEntry.Controls.Count - 1).Controls(0).FindControl("txtRadOrganDetails").Focus()
                 RunScript("$('#RptrRadDetailsEntry_txtRadOrganDetails').click();")
-                tmpRpt = Nothing
         End Select
     End Sub
     Private Function SaveRadiologyDetails() As Boolean
-        Dim _genFun As New GenFunction
         Dim vo As New RadiologyOrderingDto
         Dim objroentry As New RadiologyResultBLL
         Dim job As List(Of RadiologyItem) = New List(Of RadiologyItem)()
@@ -406,11 +397,8 @@ Partial Class EMR_RadiologyOrderingMaster
             optRadStatus.Value = dt.Rows(0)("PEC_STATUS")
             hdnRadDescript.Value = dt.Rows(0)("PE_CODE")
         End If
-        Dim tmpRpt As Repeater
-        tmpRpt = RptrRadDetailsEntry
         RptrRadDetailsEntry.Controls(RptrRadDetailsEntry.Controls.Count - 1).Controls(0).FindControl("txtRadOrganDetails").Focus()
         RunScript("$('#RptrRadDetailsEntry_txtRadOrganDetails').click();")
-        tmpRpt = Nothing
         RunScript("clearcanvas();")
         txtCoords.Value = ""
         dt2 = robj.GetRadiologyFileName(hdnRadDescript.Value, txtRadDesc.Value.Replace("'", "''"), hdnRadType.Value)
@@ -422,9 +410,7 @@ Partial Class EMR_RadiologyOrderingMaster
                 If Not IsDBNull(dt2.Rows(0)("PEC_COORDINATE")) Then
                     txtCoords.Value = "'" & HttpUtility.JavaScriptStringEncode(dt2.Rows(0)("PEC_COORDINATE")) & "'"
                     If Not txtCoords.Value = "'0'" Then
-                        Dim strcoords As String
-                        strcoords = txtCoords.Value
-                        RunScript("draw(" & strcoords & ");")
+                        RunScript("draw(" & txtCoords.Value & ");")
                     Else
                         RunScript("clearcanvas();")
                     End If
@@ -447,7 +433,6 @@ Partial Class EMR_RadiologyOrderingMaster
     <System.Web.Services.WebMethod()> _
     Public Shared Function GetImageMap(paramData As Dictionary(Of String, String)) As String
         Try
-            Dim dt As New DataTable
             Dim innerHtml As String = "<map name='map1'>"
             innerHtml &= "<area Organ='Head'  id='Head' shape='poly' value='100' "
             innerHtml &= " coords='" & paramData("Coords") & "'"
@@ -548,7 +533,6 @@ Partial Class EMR_RadiologyOrderingMaster
 
             Return True
         Catch ex As Net.WebException
-            Dim ftp_responce As Net.FtpWebResponse = DirectCast(ex.Response, System.Net.FtpWebResponse)
             Dim objgenfunction As New GenFunction
             objgenfunction.AddToLogFile("Method : " & System.Reflection.MethodBase.GetCurrentMethod().Name & " , " & "Exception: " & ex.Message & " Exception Path : " & HttpContext.Current.Request.RawUrl, ex, "", "")
             Throw
@@ -557,17 +541,14 @@ Partial Class EMR_RadiologyOrderingMaster
 
     Protected Sub Btnradtype_ServerClick(sender As Object, e As EventArgs) Handles Btnradtype.ServerClick
         Dim objGraphicalRadiologyBLL As New GraphicalRadiologyBLL
-        Dim dt As New DataTable
         Dim dt2 As New DataTable
         Dim objSettingsBLL As New SettingsBLL
         Dim objHospitalSettingsDto As New HospitalSettingsDto
         Dim radtype As String
-        Dim PECode As String
         FillRepeater()
         txtRadDesc.Value = ""
         txtRadShortName.Value = ""
         radtype = hdnRadType.Value.Trim()
-        PECode = hdnRadDescript.Value.Trim()
         txtCoords.Value = ""
         dt2 = objGraphicalRadiologyBLL.GetRadiologyType(radtype)
 
