@@ -72,19 +72,19 @@ Partial Class EMR_RadiologyOrderingMaster
 
                 If CType(con1.FindControl("txtRadOrganDetails"), HtmlInputText).Value.Trim() = "" Then
                     objgenfunction.RunScript(Me, "ShowError('Warning','View cannot be blank');", False)
-                    CType(con1.FindControl("txtRadOrganDetails"), HtmlInputText).Focus()
+                    con1.FindControl("txtRadOrganDetails").Focus()
                     Exit Sub
                 End If
 
                 If CType(con1.FindControl("txtRadProcedure"), HtmlInputText).Value.Trim() = "" Then
                     objgenfunction.RunScript(Me, "ShowError('Warning','CPT description cannot be blank');", False)
-                    CType(con1.FindControl("txtRadProcedure"), HtmlInputText).Focus()
+                    con1.FindControl("txtRadProcedure").Focus()
                     Exit Sub
                 End If
 
                 If CType(con1.FindControl("txtRadOrganDetails"), HtmlInputText).Value.Trim() = "'" Then
                     objgenfunction.RunScript(Me, "ShowError('Warning','Enter valid view');", False)
-                    CType(con1.FindControl("txtRadOrganDetails"), HtmlInputText).Focus()
+                    con1.FindControl("txtRadOrganDetails").Focus()
                     Exit Sub
                 End If
 
@@ -119,23 +119,23 @@ Partial Class EMR_RadiologyOrderingMaster
                             prow = odt1.NewRow()
                             NxtSlno = NxtSlno + 1
                             prow("Slno") = NxtSlno
-                            prow("ItemSlno") = CInt(novrecord) + 1
+                            prow("ItemSlno") = novrecord + 1
                         Else
                             objgenfunction.RunScript(Me, "ShowError('Warning','View already added');", False)
 
-                            CType(con.FindControl("txtRadOrganDetails"), HtmlInputText).Focus()
+                            con.FindControl("txtRadOrganDetails").Focus()
                             Exit Sub
                         End If
                     Else
                         objgenfunction.RunScript(Me, "ShowError('Warning','View already added');", False)
-                        CType(con.FindControl("txtRadOrganDetails"), HtmlInputText).Focus()
+                        con.FindControl("txtRadOrganDetails").Focus()
                         Exit Sub
                     End If
                 End If
 
                 If CType(con.FindControl("hidFootProcedure"), HtmlInputHidden).Value = "" Then
                     objgenfunction.RunScript(Me, "ShowError('Warning','Please enter a valid procedure');", False)
-                    CType(con.FindControl("txtRadProcedure"), HtmlInputText).Focus()
+                    con.FindControl("txtRadProcedure").Focus()
                     Exit Sub
                 End If
                 prow("Organ") = CType(con.FindControl("txtRadOrganDetails"), HtmlInputText).Value
@@ -269,7 +269,7 @@ Partial Class EMR_RadiologyOrderingMaster
 
             If RptrRadDetailsEntry.Items.Count = 0 Then
                 _genFun.RunScript(Me, "ShowError('Warning','Please add Organ details');", False)
-                CType(RptrRadDetailsEntry.Controls(RptrRadDetailsEntry.Controls.Count - 1).Controls(0).FindControl("txtRadOrganDetails"), HtmlInputText).Focus()
+                RptrRadDetailsEntry.Controls(RptrRadDetailsEntry.Controls.Count - 1).Controls(0).FindControl("txtRadOrganDetails").Focus()
                 Return False
             End If
 
