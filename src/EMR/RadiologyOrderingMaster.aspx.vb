@@ -243,8 +243,8 @@ Partial Class EMR_RadiologyOrderingMaster
     Private Function SaveRadiologyDetails() As Boolean
         Dim vo As New RadiologyOrderingDto
         Dim objroentry As New RadiologyResultBLL
-        Dim job As List(Of RadiologyItem) = New List(Of RadiologyItem)()
-        Dim objRBZ As New GraphicalRadiologyBLL
+        Dim viewItems As List(Of RadiologyItem) = New List(Of RadiologyItem)()
+        Dim objGraphicalRadiologyBLL As New GraphicalRadiologyBLL
 
         Try
 
@@ -273,19 +273,19 @@ Partial Class EMR_RadiologyOrderingMaster
                 Return False
             End If
 
-            Dim strOrganExist As String = objRBZ.CheckdataExist(hdnRadType.Value.Trim())
+            Dim strOrganExist As String = objGraphicalRadiologyBLL.CheckdataExist(hdnRadType.Value.Trim())
             Dim splitorganExist() As String = strOrganExist.Split("|")
             Dim lastimg As String = ""
-            Dim imgChanged As String = ""
+            Dim imgChangeAllowed As String = ""
             If splitorganExist.Length > 1 Then
                 lastimg = splitorganExist(1)
-                imgChanged = splitorganExist(0)
+                imgChangeAllowed = splitorganExist(0)
             Else
                 lastimg = splitorganExist(0)
             End If
 
 
-            If imgChanged = "Y" And Not lastimg = txtFilename.Value And confirm_value.Value = "" Then
+            If imgChangeAllowed = "Y" And Not lastimg = txtFilename.Value And confirm_value.Value = "" Then
                 Dim lStr As String = ""
                 lStr = "Image changed, All the marked positions will clear. Do you want to continue?"
                 Me.divconfirmation.InnerText = lStr
@@ -293,7 +293,7 @@ Partial Class EMR_RadiologyOrderingMaster
                 RunScript("ShowDialog();")
                 Return False
             End If
-            If Not imgChanged = "Y" And Not lastimg = txtFilename.Value And Not lastimg = "" Then
+            If Not imgChangeAllowed = "Y" And Not lastimg = txtFilename.Value And Not lastimg = "" Then
                 _genFun.RunScript(Me, "ShowError('Warning','Transaction exist, Cannot change image');", False)
                 txtRadType.Focus()
                 Return False
@@ -327,12 +327,12 @@ Partial Class EMR_RadiologyOrderingMaster
                     itm.ProcedureDesc = CType(tmpRpt.Items(i).FindControl("hdnProcedure"), HtmlInputHidden).Value
                     itm.TotalViews = CLng(Val(CType(tmpRpt.Items(i).FindControl("hdnTotalviews"), HtmlInputHidden).Value))
                     itm.DuplicateAllow = CType(tmpRpt.Items(i).FindControl("hdnduplicate"), HtmlInputHidden).Value
-                    job.Add(itm)
+                    viewItems.Add(itm)
                 End If
             Next
             tmpRpt = Nothing
 
-            If objroentry.InsertRadiologyOrders(vo, job) = True Then
+            If objroentry.InsertRadiologyOrders(vo, viewItems) = True Then
                 _genFun.RunScript(Me, "ShowError('Info','Data Saved')", False)
                 flag = 1
                 hdnPosClear.Value = "N"
